@@ -320,7 +320,7 @@ Public Class URN
         '
         If mURNID.Length = URN_LENGTH Then
 
-            DateOfBirth = New DateOfBirth(mURNID.Substring(4, 6))
+            DateOfBirth = New DateOfBirth(mURNID.Substring(6, 2) & mURNID.Substring(4, 2) & mURNID.Substring(8, 2))
             Gender = mURNID.Substring(10, 1)
 
             ' A String passed where Char() is expected is converted to a character array of the

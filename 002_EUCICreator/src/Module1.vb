@@ -96,16 +96,21 @@ Module Module1
 
         Dim InputTable As DataTable
         Try
-            ' CSVtoDataTable returns Nothing rather than throwing, so a failed import reaches
-            ' ProcessData as Nothing and throws there.
+            ' CSVtoDataTable returns Nothing for a file it can't read, or throws when it can't open it.
             InputTable = CSV.CSVtoDataTable(InputFile, ",")
         Catch ex As Exception
-            Console.WriteLine("Importing CSV Failed, please make sure the file is closed, verify the input path, and try again")
         End Try
+        If InputTable Is Nothing Then
+            Console.WriteLine("Importing CSV Failed, please make sure the file is closed, verify the input path, and try again")
+            Return False
+        End If
 
         Try
             ' Exceptions are rethrown and Main doesn't catch them, so they end the program.
-            WriteOutput(OutputFile, ProcessData(InputTable, FileType))
+            Dim OutputTable As DataTable = ProcessData(InputTable, FileType)
+            If OutputTable Is Nothing Then Return False
+            WriteOutput(OutputFile, OutputTable)
+            Return True
         Catch e As Exception
             ' something is wrong process data will write the error message
             Throw e
