@@ -63,11 +63,13 @@ Public Class LibraryTests
     End Sub
 
     <Fact>
-    Public Sub ImporterKeepsAQuotedCommaWhole()
+    Public Sub ImporterKeepsQuotedCommasWholeAndGivesNothingForAMissingFile()
         Dim csv = Path.GetTempFileName()
-        File.WriteAllText(csv, "ID,First,Last" & vbLf & "1,""Smith, J"",Lopez" & vbLf)
+        File.WriteAllText(csv, "ID,First,Last" & vbLf & "1,""Smith, J"",Lopez" & vbLf & """7,8"",""Curie, M"",X" & vbLf)
         Dim table = New EUCI_Creator.CSVImporter().CSVtoDataTable(csv, ","c)
         Assert.Equal({"1", "Smith, J", "Lopez"}, table.Rows(0).ItemArray)
+        Assert.Equal({"7,8", "Curie, M", "X"}, table.Rows(1).ItemArray)
+        Assert.Null(New EUCI_Creator.CSVImporter().CSVtoDataTable(csv & ".missing", ","c))
     End Sub
 
 End Class

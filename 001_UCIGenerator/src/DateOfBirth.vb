@@ -58,6 +58,7 @@ Public Class DateOfBirth
             sDay = sDate.Substring(0, 2)
             sMonth = sDate.Substring(2, 2)
             sYear = sDate.Substring(4, 2)
+            If Not IsNumeric(sYear) Then Return False
             Dim dtime As DateTime = DateTime.Now
             Dim currentYear As Integer = dtime.Year
 

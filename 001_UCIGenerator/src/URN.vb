@@ -256,6 +256,7 @@ Public Class URN
         '
         Dim outpute As String = String.Empty
         Dim Formd As String = String.Empty
+        If text Is Nothing Then Return Nothing
         For Each c As Char In text
             Formd = c.ToString().Normalize(System.Text.NormalizationForm.FormKD)
             If Formd.Length > 1 Then
@@ -388,13 +389,13 @@ Public Class URN
         'Must be passed the value as an array of chars (ie a string split into an array)
 
         '
-        'Performs a test to check if the name code is valid (ie both elements are alpha OR the first is alpha and the second is 9)
+        'Performs a test to check if the name code is valid (ie each element is a letter or 9, as MakeURNNamePart gives)
         'Result = True or False
         '
         If Code.Length = 2 Then
-            ' The first character must be an ASCII letter. The second may be a letter or "9"
-            ' (character code 57), the filler that MakeURNNamePart uses.
-            If IsAlpha(Code(0)) AndAlso (IsAlpha(Code(1)) Or Asc(Code(1)) = 57) Then
+            ' Each character may be a letter or "9" (character code 57), the filler that
+            ' MakeURNNamePart uses.
+            If (Char.IsLetter(Code(0)) OrElse Asc(Code(0)) = 57) AndAlso (Char.IsLetter(Code(1)) OrElse Asc(Code(1)) = 57) Then
                 Return True
             End If
         End If

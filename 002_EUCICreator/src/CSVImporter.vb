@@ -36,13 +36,13 @@ Public Class CSVImporter
                 ' Read the File
                 Line = mCsvReader.ReadLine()
 
-                Dim regex As Regex = New Regex(".+?""(.+?)""")
+                Dim regex As Regex = New Regex(".*?""(.+?)""")
 
                 ' Fancy regex safe comma removal to avoid quoted comma issues
                 matches = regex.Matches(Line)
                 For Each match As Match In matches
                     ' Delimiters inside quotes become "|" so the split below keeps quoted text
-                    ' whole, e.g. a,"x,y",b splits into three fields.
+                    ' whole, e.g. a,"x,y",b and "x,y",b split into three and two fields.
                     Line = Line.Replace(match.Groups(1).Value, match.Groups(1).Value.Replace(delim, "|"))
                 Next
 
@@ -76,8 +76,11 @@ Public Class CSVImporter
             Return Nothing
         Finally
             ' Cleanup
-            mCsvReader.Close()
-            mCsvReader.Dispose()
+            ' The reader is still Nothing when the file could not be opened.
+            If Not (mCsvReader Is Nothing) Then
+                mCsvReader.Close()
+                mCsvReader.Dispose()
+            End If
         End Try
 
     End Function

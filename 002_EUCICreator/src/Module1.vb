@@ -96,7 +96,7 @@ Module Module1
 
         Dim InputTable As DataTable
         Try
-            ' CSVtoDataTable returns Nothing for a file it can't read, or throws when it can't open it.
+            ' CSVtoDataTable returns Nothing for a file it can't open or read.
             InputTable = CSV.CSVtoDataTable(InputFile, ",")
         Catch ex As Exception
         End Try
