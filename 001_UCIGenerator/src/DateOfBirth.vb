@@ -59,10 +59,7 @@ Public Class DateOfBirth
             sMonth = sDate.Substring(2, 2)
             sYear = sDate.Substring(4, 2)
             If Not IsNumeric(sYear) Then Return False
-            Dim dtime As DateTime = DateTime.Now
-            Dim currentYear As Integer = dtime.Year
-
-            Dim twoDigitYear = currentYear Mod 100
+            Dim twoDigitYear = DateTime.Now.Year Mod 100
 
 
             ' Order matters: once this line runs, sYear holds four digits, so the next test fails

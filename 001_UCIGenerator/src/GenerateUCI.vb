@@ -91,19 +91,14 @@ Public Class GenerateUCI
     ''' digits.
     ''' </summary>
     Private Function HashURN(ByVal URN As String) As String
-        Dim bytURN(8) As Byte
-        Dim I As Integer
         Dim strHash As String
         strHash = ""
-        Dim Count As Integer
 
-        bytURN = System.Text.Encoding.UTF8.GetBytes(URN)
+        Dim bytURN As Byte() = System.Text.Encoding.UTF8.GetBytes(URN)
 
         Dim objSHA1 = New SHA1CryptoServiceProvider()
 
         Dim bytResult As Byte() = objSHA1.ComputeHash(bytURN)
-
-        Count = bytResult.Length
 
         For Each b As Byte In bytResult
 

@@ -174,7 +174,6 @@ Module Module1
             Dim URN As String
             URN = Client.BaseURN + Client.URNSuffix
             UCI = Hasher.GetUCI(URN)
-            Dim UCILength = UCI.Length
         Catch ex As Exception
             ErrorCount += 1
             UCI = ""
