@@ -97,7 +97,7 @@ Module Module1
         Dim InputTable As DataTable
         Try
             ' CSVtoDataTable returns Nothing for a file it can't open or read.
-            InputTable = CSV.CSVtoDataTable(InputFile, ",")
+            InputTable = CSV.CSVtoDataTable(InputFile, DELIM)
         Catch ex As Exception
         End Try
         If InputTable Is Nothing Then
@@ -225,10 +225,10 @@ Module Module1
 
             ' Overwrites any existing file.
             sw = New StreamWriter(OutputFile)
-            sw.WriteLine(idColName & "," & UCIColName)
+            sw.WriteLine(idColName & DELIM & UCIColName)
 
             For Each Row As DataRow In OutputTable.Rows
-                sw.WriteLine(Row(idColName) & "," & Row(UCIColName))
+                sw.WriteLine(Row(idColName) & DELIM & Row(UCIColName))
             Next
 
             Console.WriteLine("Output File Created")
