@@ -361,10 +361,9 @@ Public Class URN
         'Result = True or False
         '
         If TheString Is Nothing OrElse TheString = "" Then
-            ' 0 and 1 convert to False and True for the Boolean return.
-            Return 0
+            Return False
         Else
-            Return 1
+            Return True
         End If
 
     End Function

@@ -25,7 +25,7 @@ Public Class CSVImporter
             ' An empty file or a repeated header name throws here, so the import returns Nothing.
             Dim Fields() As String = Line.Split(delim)
             For i = 0 To Fields.Length - 1
-                CSVDataTable.Columns.Add(New DataColumn(Fields(i).ToString))
+                CSVDataTable.Columns.Add(New DataColumn(Fields(i)))
             Next
 
             Dim Row As DataRow
@@ -62,7 +62,7 @@ Public Class CSVImporter
 
                     ' A row with more fields than header columns throws and fails the whole
                     ' import.
-                    Row(i) = Fields(i).ToString
+                    Row(i) = Fields(i)
                 Next
 
                 ' Add the populated Row to the collection of rows
